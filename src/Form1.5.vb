@@ -199,9 +199,9 @@ Partial Public Class Form1
                             ' ReDim'd for this pass.
                             bpxx2d(x, no * 2 + 1) += bpxx2d(x, yz + no)
                         Next
-                        ' The divisor is no*no+1, which for no = 2 is 5, the number of rows
-                        ' summed. Assigning the Double to an Integer rounds it.
-                        bpxx2d(x, no * 2 + 1) = bpxx2d(x, no * 2 + 1) / (no * no + 1)
+                        ' The divisor is no*2+1, the number of rows summed. Assigning the
+                        ' Double to an Integer rounds it.
+                        bpxx2d(x, no * 2 + 1) = bpxx2d(x, no * 2 + 1) / (no * 2 + 1)
 
                     ElseIf avr_mode = 2 Then
                         If no = 0 Then

@@ -17,8 +17,12 @@ Partial Public Class Form1
             If mode = 1 Then
                 ' p steps through the marks: 1 is core 1, 2 is core 2, 3 is delta 1, 4 is delta 2
                 ' and 5 is done. With one core (ComboBox1) or one delta (ComboBox2) the second
-                ' mark is skipped.
-                If pclick = 0 Then
+                ' mark is skipped. With no marking under way (p = 0), a click sets point1 of the
+                ' two-click count.
+                If pclick = 0 And p = 0 Then
+                    point1 = New Point(StatusBarPanel2.Text, StatusBarPanel3.Text)
+                    pclick = 1
+                ElseIf pclick = 0 Then
                     If p = 1 Then
                         ' The click point is the last cursor position that MouseMove wrote into
                         ' the status panels. The text is converted implicitly because Option
@@ -225,7 +229,7 @@ Partial Public Class Form1
                             If mask = 2 Then
                                 ' The weights are 2, 4, 5, 7, 5, 4, 2 over 29 and sum to one, so
                                 ' the smoothed value stays within 0 to 255. Any mask other than 1
-                                ' to 3 leaves this column at zero, so no peaks are found and nr
+                                ' to 4 leaves this column at zero, so no peaks are found and nr
                                 ' stays 0.
                                 vals(m, no * 2 + 2) = CInt(vals(m - 3, no * 2 + 1) * 0.06896551724137931 + vals(m - 2, no * 2 + 1) * 0.13793103448275862 + vals(m - 1, no * 2 + 1) * 0.1724137931034483 + vals(m, no * 2 + 1) * 0.2413793103448276 + vals(m + 1, no * 2 + 1) * 0.1724137931034483 + vals(m + 2, no * 2 + 1) * 0.13793103448275862 + vals(m + 3, no * 2 + 1) * 0.06896551724137931)
                             ElseIf mask = 1 Then
@@ -234,7 +238,7 @@ Partial Public Class Form1
                             ElseIf mask = 3 Then
                                 ' The weights are 2, 2, 5, 7, 5, 2, 2 over 25 and sum to one.
                                 vals(m, no * 2 + 2) = CInt(vals(m - 3, no * 2 + 1) * 0.08 + vals(m - 2, no * 2 + 1) * 0.08 + vals(m - 1, no * 2 + 1) * 0.2 + vals(m, no * 2 + 1) * 0.28 + vals(m + 1, no * 2 + 1) * 0.2 + vals(m + 2, no * 2 + 1) * 0.08 + vals(m + 3, no * 2 + 1) * 0.08)
-                            ElseIf mask = 3 Then
+                            ElseIf mask = 4 Then
                                 vals(m, no * 2 + 2) = CInt(vals(m - 3, no * 2 + 1) * 0.07407407407407407 + vals(m - 2, no * 2 + 1) * 0.1111111111111111 + vals(m - 1, no * 2 + 1) * 0.18518518518518517 + vals(m, no * 2 + 1) * 0.25925925925925924 + vals(m + 1, no * 2 + 1) * 0.18518518518518517 + vals(m + 2, no * 2 + 1) * 0.1111111111111111 + vals(m + 3, no * 2 + 1) * 0.07407407407407407)
                             End If
                             st += vals(m, no * 2 + 2).ToString + vbTab 'we save every data to a string expression for preparing it to show in a textbox.
@@ -283,6 +287,7 @@ Partial Public Class Form1
                     pclick = 0
                     '-----------------
                     Dim filename As String = OpenFileDialog1.FileName
+                    If batch = True Then filename = file_names(Val(StatusBarPanel9.Text))
                     StatusBarPanel1.Text = "U or R?"
                     Dim tmp4 As String = ""
                     Dim hand As String = ""
@@ -325,8 +330,8 @@ Partial Public Class Form1
                     ' The record fields are: seven characters ending eight before the end, the
                     ' hand letter and finger digit, the direction, the ridge count, both
                     ' endpoints, no and mask. Names shorter than 14 characters throw here.
-                    res_str &= OpenFileDialog1.FileName.Substring(OpenFileDialog1.FileName.Length - 14, 7) & ","
-                    res_str &= OpenFileDialog1.FileName.Substring(OpenFileDialog1.FileName.Length - 6, 2) & ","
+                    res_str &= filename.Substring(filename.Length - 14, 7) & ","
+                    res_str &= filename.Substring(filename.Length - 6, 2) & ","
 
                     res_str &= hand & "," & nr.ToString & "," & point1.X.ToString & "," & point1.Y.ToString & ","
                     res_str &= point2.X.ToString & "," & point2.Y.ToString & "," & no.ToString & "," & mask.ToString
