@@ -178,6 +178,12 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub HelpFileIsACompiledHelpBesideTheProgram()
+        Dim help = Path.Combine(Path.GetDirectoryName(New Uri(GetType(ridge_count.Form1).Assembly.CodeBase).LocalPath), "help.chm")
+        Assert.Equal("ITSF", Text.Encoding.ASCII.GetString(File.ReadAllBytes(help), 0, 4))
+    End Sub
+
+    <Fact>
     Public Sub MouseMoveShowsTheCursorPosition()
         GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
             .Invoke(F.PictureBox1, {New MouseEventArgs(MouseButtons.None, 0, 12, 34, 0)})
