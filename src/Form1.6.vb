@@ -17,8 +17,8 @@ Partial Public Class Form1
             If mode = 1 Then
                 ' p steps through the marks: 1 is core 1, 2 is core 2, 3 is delta 1, 4 is delta 2
                 ' and 5 is done. With one core (ComboBox1) or one delta (ComboBox2) the second
-                ' mark is skipped. With no marking under way (p = 0), a click sets point1 of the
-                ' two-click count.
+                ' mark is skipped.
+                ' With no marking under way (p = 0), a click sets point1 of the two-click count.
                 If pclick = 0 And p = 0 Then
                     point1 = New Point(StatusBarPanel2.Text, StatusBarPanel3.Text)
                     pclick = 1

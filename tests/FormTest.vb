@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports System.Drawing.Imaging
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>

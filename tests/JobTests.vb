@@ -185,7 +185,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub MouseMoveShowsTheCursorPosition()
-        GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+        GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance) _
             .Invoke(F.PictureBox1, {New MouseEventArgs(MouseButtons.None, 0, 12, 34, 0)})
         Assert.Equal("12", F.StatusBarPanel2.Text)
         Assert.Equal("34", F.StatusBarPanel3.Text)
