@@ -336,6 +336,8 @@ Partial Public Class Form1
                     res_str &= hand & "," & nr.ToString & "," & point1.X.ToString & "," & point1.Y.ToString & ","
                     res_str &= point2.X.ToString & "," & point2.Y.ToString & "," & no.ToString & "," & mask.ToString
                     TextBox1.Text += vbCrLf & res_str & vbCrLf
+                    ' The loop set no to each width; "all" stays chosen for the next count.
+                    If a <> b Then no = -1
                     StatusBarPanel1.Text = "Ready"
                 End If
 

@@ -153,8 +153,11 @@ Public Class JobTests
         Assert.Equal(vbCrLf & "1234567,R2,U,8,91,40,21,45,3,4" & vbCrLf, F.TextBox1.Text)
         Assert.True(File.Exists("out3.png"))
         F.avrAll.PerformClick()
-        ClickAt(91, 40)
-        ClickAt(21, 45)
+        For Each run In {1, 2}
+            Array.ForEach(Directory.GetFiles(Dir, "out*.png"), AddressOf File.Delete)
+            ClickAt(91, 40)
+            ClickAt(21, 45)
+        Next
         Assert.All(Enumerable.Range(0, 6), Sub(n) Assert.True(File.Exists("out" & n & ".png")))
     End Sub
 
