@@ -66,16 +66,8 @@ Public MustInherit Class FormTest
                                    If reply Is Nothing Then
                                        o.Close()
                                    Else
-                                       Dim accept = CType(o.AcceptButton, Button)
-                                       Dim name = o.ActiveControl
-                                       If reply <> "" Then
-                                           ' Its folder first: Mono's dialog refuses any name while
-                                           ' it shows a folder that is gone.
-                                           name.Text = Path.GetDirectoryName(reply)
-                                           accept.PerformClick()
-                                           name.Text = reply
-                                       End If
-                                       accept.PerformClick()
+                                       If reply <> "" Then o.ActiveControl.Text = reply
+                                       o.AcceptButton.PerformClick()
                                    End If
                                    Exit For
                                Next
@@ -87,6 +79,9 @@ Public MustInherit Class FormTest
     End Function
 
     Protected Sub Open(file As String)
+        ' The dialog starts in an empty folder: Mono's hangs when it closes while drawing the
+        ' thumbnails of the images it shows, and refuses any name while it shows a folder that is gone.
+        F.OpenFileDialog1.InitialDirectory = Directory.CreateDirectory(Path.Combine(Dir, "start")).FullName
         Answer(AddressOf F.MenuItemOpen.PerformClick, file)
     End Sub
 
