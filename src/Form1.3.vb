@@ -587,7 +587,7 @@ Partial Public Class Form1
                 ' Stretches grey levels so minD maps to 0 and maxD maps to 255. For example, with
                 ' minD = 40 and maxD = 200, level 120 gives 80 * 255 / 160 = 127.5, which rounds
                 ' to 128.
-                lut(i) = CType(((i - minD) * ((maxR - minR) / (maxD - minD))) + minR, Integer)
+                lut(i) = CType(((i - minD) * ((maxR - minR) / Math.Max(maxD - minD, 1))) + minR, Integer)
                 ' Entries outside minD..maxD fall outside 0..255, so they are clamped. No pixel
                 ' uses them.
                 If lut(i) < 0 Then

@@ -70,7 +70,7 @@ Partial Public Class Form1
                 ' This stretches low_in..high_in linearly onto 0..255. For example, with low_in=40
                 ' and high_in=200, level 40 maps to 0, 200 maps to 255, and 120 maps to
                 ' CInt(127.5)=128.
-                input_lut(loi) = CInt((loi - low_in) * ((high_out - low_out) / (high_in - low_in)) + low_out)
+                input_lut(loi) = CInt((loi - low_in) * ((high_out - low_out) / Math.Max(high_in - low_in, 1)) + low_out)
                 If input_lut(loi) < 0 Then
                     input_lut(loi) = 0
                 ElseIf input_lut(loi) > 255 Then

@@ -98,27 +98,27 @@ Partial Public Class Form1
 
                 ' k is the direction from point1 to point2 in degrees, measured clockwise from +X
                 ' with Y pointing down, in 0..360. Example: point1 (0,0) and point2 (3,4) give a1
-                ' 3, b1 4 and dis 5, and acos(0.6) is 53.13 degrees. If the points share an X or a
-                ' Y, no branch matches and k keeps its earlier value.
-                If point1.X > point2.X And point1.Y > point2.Y Then
+                ' 3, b1 4 and dis 5, and acos(0.6) is 53.13 degrees. Points that share an X or a Y
+                ' fall in the branch whose result is then 0, 90, 180 or 270.
+                If point1.X > point2.X And point1.Y >= point2.Y Then
                     a1 = Math.Abs(point1.X - point2.X)
                     b1 = Math.Abs(point1.Y - point2.Y)
                     dis = Math.Sqrt(a1 * a1 + b1 * b1)
                     k = Math.Acos(a1 / dis)
                     k = k * (180 / Math.PI) + 180
-                ElseIf point1.X < point2.X And point1.Y > point2.Y Then
+                ElseIf point1.X <= point2.X And point1.Y > point2.Y Then
                     a1 = Math.Abs(point1.Y - point2.Y)
                     b1 = Math.Abs(point1.X - point2.X)
                     dis = Math.Sqrt(a1 * a1 + b1 * b1)
                     k = Math.Acos(a1 / dis)
                     k = k * (180 / Math.PI) + 270
-                ElseIf point1.X > point2.X And point1.Y < point2.Y Then
+                ElseIf point1.X >= point2.X And point1.Y < point2.Y Then
                     a1 = Math.Abs(point1.Y - point2.Y)
                     b1 = Math.Abs(point1.X - point2.X)
                     dis = Math.Sqrt(a1 * a1 + b1 * b1)
                     k = Math.Acos(a1 / dis)
                     k = k * (180 / Math.PI) + 90
-                ElseIf point1.X < point2.X And point1.Y < point2.Y Then
+                ElseIf point1.X < point2.X And point1.Y <= point2.Y Then
                     a1 = Math.Abs(point1.X - point2.X)
                     b1 = Math.Abs(point1.Y - point2.Y)
                     dis = Math.Sqrt(a1 * a1 + b1 * b1)

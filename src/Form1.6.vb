@@ -144,25 +144,25 @@ Partial Public Class Form1
                         'the horizontal and vertical lines' length on the start point and we compute its horizontal 
                         'and vertical sides.At the final step we use the cosinus rule and and equality(yeah i know it`s
                         'comes from my bad english)
-                        If point1.X > point2.X And point1.Y > point2.Y Then
+                        If point1.X > point2.X And point1.Y >= point2.Y Then
                             tmp1 = Math.Abs(point1.X - point2.X)
                             tmp3 = Math.Abs(point1.Y - point2.Y)
                             tmp2 = Math.Sqrt(tmp1 * tmp1 + tmp3 * tmp3)
                             ang = Math.Acos(tmp1 / tmp2)
                             ang = ang * (180 / Math.PI) + 180
-                        ElseIf point1.X < point2.X And point1.Y > point2.Y Then
+                        ElseIf point1.X <= point2.X And point1.Y > point2.Y Then
                             tmp1 = Math.Abs(point1.Y - point2.Y)
                             tmp3 = Math.Abs(point1.X - point2.X)
                             tmp2 = Math.Sqrt(tmp1 * tmp1 + tmp3 * tmp3)
                             ang = Math.Acos(tmp1 / tmp2)
                             ang = ang * (180 / Math.PI) + 270
-                        ElseIf point1.X > point2.X And point1.Y < point2.Y Then
+                        ElseIf point1.X >= point2.X And point1.Y < point2.Y Then
                             tmp1 = Math.Abs(point1.Y - point2.Y)
                             tmp3 = Math.Abs(point1.X - point2.X)
                             tmp2 = Math.Sqrt(tmp1 * tmp1 + tmp3 * tmp3)
                             ang = Math.Acos(tmp1 / tmp2)
                             ang = ang * (180 / Math.PI) + 90
-                        ElseIf point1.X < point2.X And point1.Y < point2.Y Then
+                        ElseIf point1.X < point2.X And point1.Y <= point2.Y Then
                             tmp1 = Math.Abs(point1.X - point2.X)
                             tmp3 = Math.Abs(point1.Y - point2.Y)
                             tmp2 = Math.Sqrt(tmp1 * tmp1 + tmp3 * tmp3)

@@ -60,7 +60,7 @@ Partial Public Class Form1
         For var = 0 To 255
             ' Stretches IntClassMin..IntClassMax onto 0..255: with 40 and 200, level 120 gives 80
             ' * 255/160 = 127.5, which CInt rounds to 128.
-            LUT(var) = CInt(((var - IntClassMin) * ((MaxInt - MinInt) / (IntClassMax - IntClassMin))) + MinInt)
+            LUT(var) = CInt(((var - IntClassMin) * ((MaxInt - MinInt) / Max(IntClassMax - IntClassMin, 1))) + MinInt)
             ' Levels outside the present range fall below 0 or above 255.
             If LUT(var) < 0 Then
                 LUT(var) = 0

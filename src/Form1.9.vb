@@ -43,15 +43,15 @@ Partial Public Class Form1
             StatusBarPanel1.Text = "Calculating Angle"
 
             ' Alpha is the direction from point1 to point2 in degrees, clockwise from +X in image
-            ' coordinates (Y down), in [0, 360). For example, (10,10) to (20,20) gives 45. If the
-            ' points share an X or a Y, no branch matches and alpha stays 0.
-            If point1.X > point2.X And point1.Y > point2.Y Then
+            ' coordinates (Y down), in [0, 360). For example, (10,10) to (20,20) gives 45. Points
+            ' that share an X or a Y give 0, 90, 180 or 270.
+            If point1.X > point2.X And point1.Y >= point2.Y Then
                 delta_x = Math.Abs(point1.X - point2.X)
                 delta_y = Math.Abs(point1.Y - point2.Y)
                 Dim delta_h As Double = Math.Sqrt(delta_x * delta_x + delta_y * delta_y)
                 alpha = Math.Acos(delta_x / delta_h)
                 alpha = alpha * 180 / Math.PI + 180
-            ElseIf point1.X < point2.X And point1.Y > point2.Y Then
+            ElseIf point1.X <= point2.X And point1.Y > point2.Y Then
                 ' In this quadrant and the next, the deltas are swapped so that acos gives 90
                 ' minus the angle to the X axis. Adding 270 or 90 then gives 360 or 180 minus that
                 ' angle.
@@ -60,13 +60,13 @@ Partial Public Class Form1
                 Dim delta_h As Double = Math.Sqrt(delta_x * delta_x + delta_y * delta_y)
                 alpha = Math.Acos(delta_x / delta_h)
                 alpha = alpha * 180 / Math.PI + 270
-            ElseIf point1.X > point2.X And point1.Y < point2.Y Then
+            ElseIf point1.X >= point2.X And point1.Y < point2.Y Then
                 delta_x = Math.Abs(point1.Y - point2.Y)
                 delta_y = Math.Abs(point1.X - point2.X)
                 Dim delta_h As Double = Math.Sqrt(delta_x * delta_x + delta_y * delta_y)
                 alpha = Math.Acos(delta_x / delta_h)
                 alpha = alpha * 180 / Math.PI + 90
-            ElseIf point1.X < point2.X And point1.Y < point2.Y Then
+            ElseIf point1.X < point2.X And point1.Y <= point2.Y Then
                 delta_x = Math.Abs(point1.X - point2.X)
                 delta_y = Math.Abs(point1.Y - point2.Y)
                 Dim delta_h As Double = Math.Sqrt(delta_x * delta_x + delta_y * delta_y)

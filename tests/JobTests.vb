@@ -20,6 +20,9 @@ Public Class JobTests
         Assert.Equal(0, Grey(0, 0))
         Assert.Equal(255, Grey(5, 0))
         Assert.Equal(128, Grey(119, 79))
+        ' One grey level alone has nothing to stretch: it becomes the darkest.
+        Open(Stripes("7654321_L3.bmp", 120, 120, 120))
+        Assert.Equal(0, Grey(119, 79))
     End Sub
 
     <Fact>
@@ -46,7 +49,7 @@ Public Class JobTests
     <Fact>
     Public Sub BatchPanelsStepThroughTheImages()
         Stripes("1234567_R2.bmp")
-        Stripes("7654321_L3.bmp")
+        Stripes("7654321_L3.bmp", 120, 120, 120)
         BatchOpen()
         Dim names = Directory.GetFiles(Dir, "???????_??.bmp")
         Assert.Equal("At first image", ClickPanel(F.StatusBarPanel10))
@@ -152,6 +155,9 @@ Public Class JobTests
         ClickAt(21, 45)
         Assert.Equal(vbCrLf & "1234567,R2,U,8,91,40,21,45,3,4" & vbCrLf, F.TextBox1.Text)
         Assert.True(File.Exists("out3.png"))
+        ClickAt(91, 40)
+        ClickAt(21, 40)
+        Assert.EndsWith(vbCrLf & "1234567,R2,U,8,91,40,21,40,3,4" & vbCrLf, F.TextBox1.Text)
         F.avrAll.PerformClick()
         For Each run In {1, 2}
             Array.ForEach(Directory.GetFiles(Dir, "out*.png"), AddressOf File.Delete)
