@@ -180,11 +180,11 @@ Partial Public Class Form1
                 ReDim bpxx2d(Math.Abs(point2r.X - point1r.X) + 6, no * 2 + 4)
 
                 For j = -no To no ' shiru
-                    For i = -3 To Math.Abs(point2r.X - point1r.X) + 2 ' dolgota
+                    For i = -3 To Math.Abs(point2r.X - point1r.X) + 3 ' dolgota
                         ' The value is inverted with 255 - R so dark ridges become peaks. Only the
                         ' red channel is read, so a grey image is expected. Every sample must lie
                         ' inside imageRotated or GetPixel throws. That needs no rows of margin
-                        ' above and below, 3 columns left of point1r and 2 right of point2r.
+                        ' above and below, 3 columns left of point1r and 3 right of point2r.
                         bpxx2d(i + 3, j + no) = 255 - imageRotated.GetPixel(point1r.X + i, point1r.Y + j).R
                     Next
                 Next

@@ -201,7 +201,7 @@ Partial Public Class Form1
                         ReDim vals(Math.Abs(point2r.X - point1r.X) + 6, no * 2 + 4)   'data from each rotated image)
                         Dim i, j As Integer
                         For i = -no To no
-                            For j = -3 To Math.Abs(point2r.X - point1r.X) + 2
+                            For j = -3 To Math.Abs(point2r.X - point1r.X) + 3
                                 ' Subtracting from 255 turns dark ridges into high values, so
                                 ' ridges show up as peaks. Only the red channel is read. point1r
                                 ' must be at least 3 pixels from the left edge and no rows from
@@ -484,8 +484,8 @@ Partial Public Class Form1
 
 
         'after p() calculated we need to know the smallest x and y outputs examples x1=-10, x2=-67 Y1=350 Y2=-67 
-        Dim xmin As Single = Math.Abs(p(0).X)
-        Dim Ymin As Single = Math.Abs(p(0).Y)
+        Dim xmin As Single = p(0).X
+        Dim Ymin As Single = p(0).Y
         For ri = 1 To 3 'it'ill give xmin=-67 ymin=-67
             If xmin > p(ri).X Then
                 xmin = p(ri).X
@@ -504,14 +504,17 @@ Partial Public Class Form1
             TextBox1.Text += p(ri).ToString & vbCrLf
         Next ri
         TextBox1.Text += xmin.ToString & vbCrLf & Ymin.ToString & vbCrLf
-        'then we will make a new bitmap with 2*width and 2*height size
-        new_image = New Bitmap(CInt(xmin * -2), CInt(Ymin * -2))
+        'then we will make a new bitmap as large as the shifted corners reach
+        new_image = New Bitmap(p.Max(Function(q) q.X), p.Max(Function(q) q.Y))
         'make our graphics object from it
         grp = Drawing.Graphics.FromImage(new_image)
         ReDim Preserve p(2)
         grp.DrawImage(norm_imgt, p)
-        point.X = point.X + (new_image.Width - norm_imgt.Width) / 2
-        point.Y = point.Y + (new_image.Height - norm_imgt.Height) / 2
-        Return new_image.Clone
+        point.X = point.X - xmin - cx
+        point.Y = point.Y - Ymin - cy
+        grp.Dispose()
+        norm_imgt.Dispose()
+        ImgRot = new_image.Clone
+        new_image.Dispose()
     End Function
 End Class

@@ -215,7 +215,7 @@ Partial Public Class Form1
         For j = 0 To img_2.Height - 1
             For i = 0 To img_2.Width - 1
 
-                StatusBarPanel1.Text = (j + 1).ToString & "/" & img_2.Width.ToString
+                StatusBarPanel1.Text = (j + 1).ToString & "/" & img_2.Height.ToString
                 ' Neighbours outside the image count as white (255), so edge pixels see a step
                 ' towards white.
                 If (i + 1) > (img_2.Width - 1) Or (j + 1) > (img_2.Height - 1) Then
@@ -294,7 +294,7 @@ Partial Public Class Form1
 
         For j = 0 To img_2.Height - 1
             For i = 0 To img_2.Width - 1
-                StatusBarPanel1.Text = (j + 1).ToString & "/" & img_2.Width.ToString
+                StatusBarPanel1.Text = (j + 1).ToString & "/" & img_2.Height.ToString
                 nx23 = 0
                 ny23 = 0
                 g23 = 0

@@ -115,7 +115,7 @@ Partial Public Class Form1
             Dim i_type(Math.Abs(point2r.X - point1r.X) + 6, no * 2 + 4) As Integer
 
             For a = 0 - no To no Step +1
-                For b = -3 To Math.Abs(point2r.X - point1r.X) + 2 Step +1
+                For b = -3 To Math.Abs(point2r.X - point1r.X) + 3 Step +1
                     ' GetPixel throws if a point lies within 3 pixels of the image edge or within
                     ' no rows of the top or bottom.
                     ct = dim_img.GetPixel(point1r.X + b, point1r.Y + a)
@@ -131,7 +131,7 @@ Partial Public Class Form1
                     For d = 0 - no To no Step +1
                         i_type(c, no * 2 + 1) += i_type(c, d + no)
                     Next
-                    i_type(c, no * 2 + 1) = CInt(i_type(c, no * 2 + 1) / (no * no + 1))
+                    i_type(c, no * 2 + 1) = CInt(i_type(c, no * 2 + 1) / (no * 2 + 1))
                 ElseIf avr_mode = 2 Then
                     'Median
                     If no = 0 Then
@@ -143,7 +143,7 @@ Partial Public Class Form1
                         Next
                         Array.Sort(i_type_med)
                         If i_type_med.Length Mod 2 = 1 Then
-                            i_type(c, no * 2 + 1) = i_type_med(CInt(i_type_med.Length / 2 - 1.5))
+                            i_type(c, no * 2 + 1) = i_type_med(CInt(i_type_med.Length / 2 - 0.5))
                         Else
                             i_type(c, no * 2 + 1) = CInt((i_type_med(CInt(i_type_med.Length / 2 - 1)) + i_type_med(CInt(i_type_med.Length / 2))) / 2)
                         End If
