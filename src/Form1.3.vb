@@ -609,10 +609,14 @@ Partial Public Class Form1
             Next
 
             ' Clones give the picture box its own copy, so effect_img can be disposed.
+            temp_img.Dispose()
             temp_img = effect_img.Clone
+            If norm_img IsNot Nothing Then norm_img.Dispose()
             norm_img = effect_img.Clone
+            If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
             PictureBox1.Image = norm_img.Clone
             effect_img.Dispose()
+            temp_img.Dispose()
             StatusBarPanel1.Text = "Ready"
 
         End If

@@ -95,8 +95,11 @@ Partial Public Class Form1
             Next
             ' Clones give norm_img and the PictureBox their own bitmaps, so both stay valid after
             ' the working bitmaps are disposed below.
+            myBitmap.Dispose()
             myBitmap = CType(newBitmap.Clone(), Bitmap)
+            If norm_img IsNot Nothing Then norm_img.Dispose()
             norm_img = CType(myBitmap.Clone(), Bitmap)
+            If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
             PictureBox1.Image = CType(myBitmap.Clone(), Bitmap)
             newBitmap.Dispose()
             newBitmap = Nothing

@@ -511,16 +511,20 @@ Partial Public Class Form1
                 Dim yn_b As Boolean
                 Dim yn_rimg As String
 
+                gr.Dispose()
                 If out_rot_img = True Then
                     ' The suffix is appended to the full path, extension included.
                     imageRotated.Save(strx + "_r_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)
-                    imageRotated.Dispose()
                 End If
+                imageRotated.Dispose()
 
                 If out_debug_img = True Then
                     b_p.Save(strx + "_w_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)
-                    b_p.Dispose()
                 End If
+                g2.Dispose()
+                base_black.Dispose()
+                base_blue.Dispose()
+                b_p.Dispose()
 
                 ' The fields are id, hand and finger, U or R, count, core X,Y, delta X,Y, no,
                 ' avr_mode, mask and mask1a.
@@ -582,6 +586,7 @@ Partial Public Class Form1
             ' disposed.
             PictureBox1.Image = myBitmap.Clone
             g.Dispose()
+            myPen2.Dispose()
             myBitmap.Dispose()
 
 

@@ -38,8 +38,10 @@ Partial Public Class Form1
                         oldgrap.DrawLine(oldpen, cores(0).X - 5, cores(0).Y, cores(0).X + 5, cores(0).Y)
                         ' The PictureBox keeps its own clone, so the working bitmap and its
                         ' Graphics can be disposed right away.
+                        PictureBox1.Image.Dispose()
                         PictureBox1.Image = oldbit.Clone
                         oldgrap.Dispose()
+                        oldpen.Dispose()
                         oldbit.Dispose()
                         If ComboBox1.Text = 1 Then
                             p = 3
@@ -58,8 +60,10 @@ Partial Public Class Form1
                         oldpen = New Pen(Color.Red, 1)
                         oldgrap.DrawLine(oldpen, cores(1).X, cores(1).Y - 5, cores(1).X, cores(1).Y + 5)
                         oldgrap.DrawLine(oldpen, cores(1).X - 5, cores(1).Y, cores(1).X + 5, cores(1).Y)
+                        PictureBox1.Image.Dispose()
                         PictureBox1.Image = oldbit.Clone
                         oldgrap.Dispose()
+                        oldpen.Dispose()
                         oldbit.Dispose()
                         p = 3
                         StatusBarPanel1.Text = "Define Delta 1"
@@ -75,8 +79,10 @@ Partial Public Class Form1
                         oldgrap.DrawLine(oldpen, deltas(0).X - 5, deltas(0).Y, deltas(0).X + 5, deltas(0).Y)
 
                         If ComboBox2.Text = "1" Then oldgrap.DrawLine(oldpen, cores(0), deltas(0))
+                        PictureBox1.Image.Dispose()
                         PictureBox1.Image = oldbit.Clone
                         oldgrap.Dispose()
+                        oldpen.Dispose()
                         oldbit.Dispose()
                         If ComboBox2.Text = 1 Then
                             p = 5
@@ -104,8 +110,10 @@ Partial Public Class Form1
                             oldgrap.DrawLine(oldpen, cores(0), deltas(0))
                             oldgrap.DrawLine(oldpen, cores(1), deltas(1))
                         End If
+                        PictureBox1.Image.Dispose()
                         PictureBox1.Image = oldbit.Clone
                         oldgrap.Dispose()
+                        oldpen.Dispose()
                         oldbit.Dispose()
                         p = 5
                         StatusBarPanel1.Text = "Ready"
@@ -278,11 +286,13 @@ Partial Public Class Form1
                         ' One file per averaging width is written to the current directory, and
                         ' each run overwrites it.
                         rot_img.Save("out" & no.ToString & ".png", Imaging.ImageFormat.Png)
+                        gr.Dispose()
                         rot_img.Dispose()
                     Next n
                     newgrap.DrawLine(newpen, point1, point2)
                     PictureBox1.Image = nw_img.Clone
                     newgrap.Dispose()
+                    newpen.Dispose()
                     nw_img.Dispose()
                     pclick = 0
                     '-----------------
@@ -431,7 +441,10 @@ Partial Public Class Form1
         ' In the 90-degree example X shifts by (300-400)/2 = -50 and Y by +50.
         point.X = point.X + (new_image.Width - norm_imgt.Width) / 2
         point.Y = point.Y + (new_image.Height - norm_imgt.Height) / 2
-        Return new_image.Clone
+        grp.Dispose()
+        norm_imgt.Dispose()
+        ImgRot = new_image.Clone
+        new_image.Dispose()
 
     End Function
     ''' <summary>

@@ -71,7 +71,10 @@ Partial Public Class Form1
         point1r.Y += (dib1.Height - dib.Height) / 2
         point2r.X += (dib1.Width - dib.Width) / 2
         point2r.Y += (dib1.Height - dib.Height) / 2
-        Return dib1.Clone
+        g.Dispose()
+        dib.Dispose()
+        ImgRot = dib1.Clone
+        dib1.Dispose()
     End Function
     ''' <summary>
     ''' Same rotation as ImgRot(angle), but of img. img is disposed once it has been cloned, so the
@@ -128,7 +131,10 @@ Partial Public Class Form1
         point1r.Y += (dib1.Height - dib.Height) / 2
         point2r.X += (dib1.Width - dib.Width) / 2
         point2r.Y += (dib1.Height - dib.Height) / 2
-        Return dib1.Clone
+        g.Dispose()
+        dib.Dispose()
+        ImgRot = dib1.Clone
+        dib1.Dispose()
     End Function
 
     ''' <summary>
@@ -140,9 +146,6 @@ Partial Public Class Form1
         If opened = True Then
             Dim count_value As String = ""
             Dim img_name As String = ""
-            'запись значения
-            Dim writer As New StreamWriter("manual_" & DateTime.Today.Day.ToString & "-" & _
-                                           DateTime.Today.Month.ToString & "-" & DateTime.Today.Year.ToString & ".csv", True)
             If batch Then
                 ' A VB Collection is 1-based, so the panel must hold a 1-based index. Val gives 0
                 ' for non-numeric text, and index 0 throws.
@@ -155,6 +158,9 @@ Partial Public Class Form1
             ' characters throws.
             count_value &= img_name.Substring(img_name.Length - 14, 7) & "," & _
                         img_name.Substring(img_name.Length - 6, 2)
+            'запись значения
+            Dim writer As New StreamWriter("manual_" & DateTime.Today.Day.ToString & "-" & _
+                                           DateTime.Today.Month.ToString & "-" & DateTime.Today.Year.ToString & ".csv", True)
             writer.WriteLine(count_value)
             writer.Close()
             TextBox1.Text &= "MANUAL COUNT - " & count_value & vbNewLine
@@ -187,6 +193,7 @@ Partial Public Class Form1
             Next
         Next
         dib3.Save(img_name & "_c.png", System.Drawing.Imaging.ImageFormat.Png)
+        dib2.Dispose()
         StatusBarPanel1.Text = "Ready"
     End Function
 

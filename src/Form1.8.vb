@@ -80,11 +80,13 @@ Partial Public Class Form1
             Next
         Next
         'normalize image
+        b0.Dispose()
         b0 = CType(b1.Clone, Bitmap)
         ' A clone is kept so b1 can be disposed.
         norm_img = CType(b1.Clone, Bitmap)
         'clean up
         b1.Dispose()
+        b0.Dispose()
         StatusBarPanel1.Text = "Ready"
         Dim t_end As DateTime = Now
         Dim t_diff As TimeSpan = t_end.Subtract(t_start)

@@ -398,11 +398,17 @@ Partial Public Class Form1
             End If
 
             If out_rot_img = True Then
-                dim_img.Dispose()
+                dim_img.Save(name + "_r_" + ol2 + ".png", ImageFormat.Png)
             End If
+            g1.Dispose()
+            dim_img.Dispose()
             If out_debug_img = True Then
-                img_chart.Dispose()
+                img_chart.Save(name + "_w_" + ol2 + ".png", ImageFormat.Png)
             End If
+            g2.Dispose()
+            aPen_black.Dispose()
+            aPen_blue.Dispose()
+            img_chart.Dispose()
 
             outln += name.Substring(name.Length - 14, 7) & ","
             outln += name.Substring(name.Length - 6, 2) & ","
@@ -428,6 +434,7 @@ Partial Public Class Form1
 
         pclick = 0
         g.Dispose()
+        aPen.Dispose()
         out_img.Dispose()
 
         StatusBarPanel1.Text = "Ready"
