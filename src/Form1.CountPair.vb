@@ -5,10 +5,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
     Private Function countr(ByVal name As String, ByVal core As Point, ByVal delta As Point)
         Dim time_s As DateTime
         Dim time_e As DateTime

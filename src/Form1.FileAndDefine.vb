@@ -4,10 +4,6 @@ Imports System.IO
 Partial Public Class Form1
    Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
     Private Sub MenuItemOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemOpen.Click
         ' This is cleared first so that a cancelled dialog leaves saving and marking disabled.
         opened = False

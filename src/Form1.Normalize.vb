@@ -9,10 +9,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Runtime.InteropServices
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
-#Region " Windows Form Designer generated code "
-
-#End Region
-
 #Region "Image Processing Code"
 #Region "Normalize Code"
     'Fingerprints acquired can have many different gray levels. This normalization technique makes sure that images have a minimum

@@ -9,8 +9,6 @@ Imports Microsoft.VisualBasic
 Imports System.Drawing.Imaging
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
-#Region " Windows Form Designer generated code "
-#End Region
 
     Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
         If opened Then

@@ -2,9 +2,6 @@ Imports System.IO
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
-#Region " Windows Form Designer generated code "
-
-#End Region
 
     ''' <summary>
     ''' Returns a copy of norm_img rotated by angle degrees about its centre, on a canvas just large
