@@ -24,11 +24,7 @@ Partial Public Class Form1
         Dim a1, b1, dis As Double
         Dim k As Double
         Dim myBitmap As Bitmap
-        Dim aaa As Integer
         Dim myPen2 As Pen
-        Dim str1 As String
-        Dim bb As Integer
-        Dim yy As Integer
 
         If opened = False Then Exit Sub
         If p <> 5 Then Exit Sub
@@ -69,7 +65,6 @@ Partial Public Class Form1
                     point2 = deltas(1)
                 End If
             End If
-            str1 = ""
 
             ' Lines are drawn on a copy so norm_img stays unmarked.
             myBitmap = norm_img.Clone
@@ -78,21 +73,10 @@ Partial Public Class Form1
 
             myPen2 = New Pen(Color.Red, 1)
 
-            Dim mask2 As Integer
-            If mask = -1 Then
-                mask2 = 4
-                aaa = 1
-            Else
-                mask2 = mask
-                aaa = mask
-            End If
-
             c = 0
 
             ' This loop runs exactly once per pair.
             For mask1 As Integer = 1 To 1
-
-                str1 = ""
 
                 StatusBarPanel1.Text = "Calculating Angle (" + p.ToString + "/" + ccore.ToString + ")"
 
@@ -128,9 +112,6 @@ Partial Public Class Form1
 
                 StatusBarPanel1.Text = "Rotating Image (" + p.ToString + "/" + ccore.ToString + ")" + """"
 
-                Dim angle As Double = k * (Math.PI / 180)
-                Dim ss As Double = Math.Sin(angle)
-                Dim cc As Double = Math.Cos(angle)
                 Dim cx As Double = myBitmap.Width / 2
                 Dim cy As Double = myBitmap.Height / 2
 
@@ -150,24 +131,16 @@ Partial Public Class Form1
 
                 Dim imageRotated As Bitmap = CType(ImgRot(k), Bitmap)
 
-                Dim gr As Graphics = CType(Graphics.FromImage(imageRotated), Graphics)
-
                 Dim i_min, i_max As Integer
-                Dim max_left, max_right As Integer
 
                 ' These are reset on every pass, so the smoothing always uses mask 2 and the row
                 ' average uses kernel 1. Both values are also written to the log.
                 mask = 2
                 mask1a = 1
 
-                Dim freq_base, freq_dened, freq_dened_th, freq As Integer
-                Dim start As Boolean
-                Dim t As Integer
-                Dim found As Boolean
                 Dim bpx_string1 As String = ""
 
-                Dim bpxx2(), bpxx2_d(), bpxx2_der(), bpxx As Integer
-                Dim bpxx2a(), bpxx2d(,) As Integer
+                Dim bpxx2d(,) As Integer
 
 
                 StatusBarPanel1.Text = "Getting Data (Avr=" + no.ToString + ") (" + p.ToString + "/" + ccore.ToString + ")"
@@ -507,11 +480,6 @@ Partial Public Class Form1
 
                 Dim iiTT As String = ""
 
-                Dim yn As Boolean
-                Dim yn_b As Boolean
-                Dim yn_rimg As String
-
-                gr.Dispose()
                 If out_rot_img = True Then
                     ' The suffix is appended to the full path, extension included.
                     imageRotated.Save(strx + "_r_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)

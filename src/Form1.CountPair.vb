@@ -19,15 +19,6 @@ Partial Public Class Form1
         out_img = norm_img.Clone()
         Dim g As Graphics = Graphics.FromImage(out_img)
         Dim aPen As Pen = New Pen(Color.Red, 1.0F)
-        Dim offs As Integer
-        Dim avr As Integer
-        If mask = -1 Then
-            offs = 4
-            avr = 1
-        Else
-            offs = mask
-            avr = mask
-        End If
 
         i = 0
 
@@ -72,10 +63,7 @@ Partial Public Class Form1
 
             StatusBarPanel1.Text = "Rotating Image"
 
-            Dim rad, sin, cos, x0, y0, xq, yq As Double
-            rad = alpha * Math.PI / 180
-            sin = Math.Sin(rad)
-            cos = Math.Cos(rad)
+            Dim x0, y0 As Double
             x0 = out_img.Width / 2
             y0 = out_img.Height / 2
 
@@ -96,7 +84,6 @@ Partial Public Class Form1
             ' The coordinates sampled below come from point1r and point2r, so dim_img must be
             ' rotated the same way about its centre.
             Dim dim_img As Bitmap = ImgRot(alpha)
-            Dim g1 As Graphics = Graphics.FromImage(dim_img)
             ' These values are fixed here whatever mask held on entry. Across-row smoothing uses
             ' kernel 1 and along-line smoothing uses kernel 2, and the CSV logs these values.
             mask = 2
@@ -396,7 +383,6 @@ Partial Public Class Form1
             If out_rot_img = True Then
                 dim_img.Save(name + "_r_" + ol2 + ".png", ImageFormat.Png)
             End If
-            g1.Dispose()
             dim_img.Dispose()
             If out_debug_img = True Then
                 img_chart.Save(name + "_w_" + ol2 + ".png", ImageFormat.Png)

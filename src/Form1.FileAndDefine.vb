@@ -32,7 +32,6 @@ Partial Public Class Form1
             Dim i As Integer
             Dim j As Integer
             Dim loi As Integer
-            Dim his As Integer
             Dim input_lut(255) As Integer
 
             StatusBarPanel1.Text = "Generating Histogram"
@@ -76,7 +75,6 @@ Partial Public Class Form1
 
             StatusBarPanel1.Text = "Applying LUT to Image"
             Dim istmp As Integer
-            istmp = 0
             istmp = 0
 
             Dim newBitmap As New Bitmap(myBitmap.Width, myBitmap.Height)

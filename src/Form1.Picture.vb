@@ -176,11 +176,7 @@ Partial Public Class Form1
                             ang *= 180 / Math.PI
                         End If
                         StatusBarPanel1.Text = "Rotating Image"
-                        Dim radian, sinus, cosinus As Double
                         Dim isx, isy As Double
-                        radian = ang * (Math.PI / 180)
-                        sinus = Math.Sin(radian)
-                        cosinus = Math.Cos(radian)
                         isx = nw_img.Width / 2
                         isy = nw_img.Height / 2
                         Dim myMatrix As New System.Drawing.Drawing2D.Matrix
@@ -194,7 +190,6 @@ Partial Public Class Form1
                         point2r = myArray(1)
                         'Now after rotating we will get a bitmap from it that we want to scan
                         Dim rot_img As Bitmap = ImgRot(ang)
-                        Dim gr As Graphics = Graphics.FromImage(rot_img)
                         no = n
                         Dim st As String = ""
                         StatusBarPanel1.Text = "Getting Data (Avr=" & no.ToString & ")" 'after rotating we will get an int array(by this we want to extract 
@@ -284,7 +279,6 @@ Partial Public Class Form1
                         ' One file per averaging width is written to the current directory, and
                         ' each run overwrites it.
                         rot_img.Save("out" & no.ToString & ".png", Imaging.ImageFormat.Png)
-                        gr.Dispose()
                         rot_img.Dispose()
                     Next n
                     newgrap.DrawLine(newpen, point1, point2)

@@ -203,12 +203,12 @@ Partial Public Class Form1
         Dim img_2 As Bitmap = norm_img.Clone  'orig
         Dim orient As New Bitmap(img_2.Width, img_2.Height)
         Dim cor As New Bitmap(img_2.Width, img_2.Height)
-        Dim pb, pc, pg, pd, pe As Color
+        Dim pb, pc, pd, pe As Color
         Dim i, j As Integer
         Dim xdif(img_2.Width - 1, img_2.Height - 1) As Double
         Dim ydif(img_2.Width - 1, img_2.Height - 1) As Double
         Dim el(img_2.Width - 1, img_2.Height - 1) As vector
-        Dim a, b, c, fi As Double
+        Dim a, b, c As Double
         Dim eta(img_2.Width - 1, img_2.Height - 1) As vector
         Dim yEl As vector
         Dim FiNumb As vector
@@ -276,7 +276,6 @@ Partial Public Class Form1
             Next
         Next
         ' FingerPrint
-        Dim st_dev As Double
         ' Weight table indexed by offset + 7, so offsets -7..7 map to 0..14. It is symmetric in
         ' both axes and about its diagonal.
         Dim FingerPrint(14, 14) As Double
