@@ -403,16 +403,16 @@ Partial Public Class Form1
 
                 StatusBarPanel1.Text = "U or R? (" + p.ToString + "/" + ccore.ToString + ")"
 
-                Dim uorr As String = ""
-                Dim mz As String = ""
+                Dim hand As String = ""
+                Dim finger As String = ""
                 Dim uorr_symbol As String = ""
 
-                Dim strx As String = ""
+                Dim img_name As String = ""
 
                 If batch = True Then
-                    strx = file_names(Val(StatusBarPanel9.Text))
+                    img_name = file_names(Val(StatusBarPanel9.Text))
                 Else
-                    strx = OpenFileDialog1.FileName
+                    img_name = OpenFileDialog1.FileName
                 End If
 
 
@@ -420,29 +420,29 @@ Partial Public Class Form1
                 ' R or L, the finger digit 1–5 and a 4-character extension. Example:
                 ' "1234567_R2.png" gives "1234567" and "R2". A path under 14 characters makes the
                 ' Substring calls below throw.
-                If StrComp(strx.Chars(strx.Length - 6), "R") = 0 Then
-                    uorr = "Right"
-                ElseIf StrComp(strx.Chars(strx.Length - 6), "L") = 0 Then
-                    uorr = "Left"
+                If StrComp(img_name.Chars(img_name.Length - 6), "R") = 0 Then
+                    hand = "Right"
+                ElseIf StrComp(img_name.Chars(img_name.Length - 6), "L") = 0 Then
+                    hand = "Left"
                 End If
 
-                If StrComp(strx.Chars(strx.Length - 5), "1") = 0 Then
-                    mz = "Thumb"
-                ElseIf StrComp(strx.Chars(strx.Length - 5), "2") = 0 Then
-                    mz = "Index"
-                ElseIf StrComp(strx.Chars(strx.Length - 5), "3") = 0 Then
-                    mz = "Middle"
-                ElseIf StrComp(strx.Chars(strx.Length - 5), "4") = 0 Then
-                    mz = "Ring"
-                ElseIf StrComp(strx.Chars(strx.Length - 5), "5") = 0 Then
-                    mz = "Pinky"
+                If StrComp(img_name.Chars(img_name.Length - 5), "1") = 0 Then
+                    finger = "Thumb"
+                ElseIf StrComp(img_name.Chars(img_name.Length - 5), "2") = 0 Then
+                    finger = "Index"
+                ElseIf StrComp(img_name.Chars(img_name.Length - 5), "3") = 0 Then
+                    finger = "Middle"
+                ElseIf StrComp(img_name.Chars(img_name.Length - 5), "4") = 0 Then
+                    finger = "Ring"
+                ElseIf StrComp(img_name.Chars(img_name.Length - 5), "5") = 0 Then
+                    finger = "Pinky"
                 End If
 
                 ' For a right hand, a delta left of the core (point1.X > point2.X) is U and
                 ' otherwise R, and a left hand is mirrored. CLeft is added to U counts and CRight
                 ' to R counts, so the logged count includes the correction. With neither R nor L
                 ' the symbol stays empty and nothing is added.
-                If StrComp(uorr, "Right") = 0 Then
+                If StrComp(hand, "Right") = 0 Then
                     If point1.X > point2.X Then
                         uorr_symbol = "U"
                         ' Val reads the leading number of the text and Int rounds down, so "-1.5"
@@ -458,7 +458,7 @@ Partial Public Class Form1
                             c = c + Int(Val(CRight.Text))
                         End If
                     End If
-                ElseIf StrComp(uorr, "Left") = 0 Then
+                ElseIf StrComp(hand, "Left") = 0 Then
                     If point1.X > point2.X Then
                         uorr_symbol = "R"
 
@@ -478,16 +478,16 @@ Partial Public Class Form1
                     End If
                 End If
 
-                Dim iiTT As String = ""
+                Dim log_string As String = ""
 
                 If out_rot_img = True Then
                     ' The suffix is appended to the full path, extension included.
-                    imageRotated.Save(strx + "_r_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)
+                    imageRotated.Save(img_name + "_r_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)
                 End If
                 imageRotated.Dispose()
 
                 If out_debug_img = True Then
-                    b_p.Save(strx + "_w_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)
+                    b_p.Save(img_name + "_w_" + uorr_symbol + ".png", Imaging.ImageFormat.Png)
                 End If
                 g2.Dispose()
                 base_black.Dispose()
@@ -496,41 +496,41 @@ Partial Public Class Form1
 
                 ' The fields are id, hand and finger, U or R, count, core X,Y, delta X,Y, no,
                 ' avr_mode, mask and mask1a.
-                iiTT = iiTT + strx.Substring(strx.Length - 14, 7) + ","
-                iiTT = iiTT + strx.Substring(strx.Length - 6, 2) + ","
-                iiTT = iiTT + uorr_symbol + "," + c.ToString + "," + point1.X.ToString + "," + point1.Y.ToString + ","
-                iiTT = iiTT + point2.X.ToString + "," + point2.Y.ToString + "," + no.ToString + "," + avr_mode.ToString + "," + mask.ToString + "," + mask1a.ToString
+                log_string = log_string + img_name.Substring(img_name.Length - 14, 7) + ","
+                log_string = log_string + img_name.Substring(img_name.Length - 6, 2) + ","
+                log_string = log_string + uorr_symbol + "," + c.ToString + "," + point1.X.ToString + "," + point1.Y.ToString + ","
+                log_string = log_string + point2.X.ToString + "," + point2.Y.ToString + "," + no.ToString + "," + avr_mode.ToString + "," + mask.ToString + "," + mask1a.ToString
 
                 Dim myStreamWriter As StreamWriter
                 ' The path is relative, so the file lands in the current working directory, and
                 ' day and month are not zero-padded. Append mode creates the file or adds to it,
                 ' with one open and close per row.
                 myStreamWriter = New StreamWriter("count_" & Date.Today.Day.ToString & "-" & Date.Today.Month.ToString & "-" & Date.Today.Year.ToString & ".csv", True)
-                myStreamWriter.WriteLine(iiTT)
+                myStreamWriter.WriteLine(log_string)
                 myStreamWriter.Close()
 
-                TextBox1.Text = TextBox1.Text & iiTT & ControlChars.NewLine
+                TextBox1.Text = TextBox1.Text & log_string & ControlChars.NewLine
 
                 ' With one pair, a placeholder row for the other side (count 0, coordinates -1) is
                 ' logged too, so each print yields both a U and an R row.
                 If ccore = 1 Then
-                    iiTT = ""
-                    iiTT = iiTT + strx.Substring(strx.Length - 14, 7) + ","
-                    iiTT = iiTT + strx.Substring(strx.Length - 6, 2) + ","
+                    log_string = ""
+                    log_string = log_string + img_name.Substring(img_name.Length - 14, 7) + ","
+                    log_string = log_string + img_name.Substring(img_name.Length - 6, 2) + ","
                     If uorr_symbol = "R" Then
-                        iiTT += "U" + ","
+                        log_string += "U" + ","
                     Else
-                        iiTT += "R" + ","
+                        log_string += "R" + ","
                     End If
-                    iiTT += "0,-1,-1,"
+                    log_string += "0,-1,-1,"
 
-                    iiTT = iiTT + "-1,-1," + no.ToString + "," + avr_mode.ToString + "," + mask.ToString + "," + mask1a.ToString
+                    log_string = log_string + "-1,-1," + no.ToString + "," + avr_mode.ToString + "," + mask.ToString + "," + mask1a.ToString
 
                     myStreamWriter = New StreamWriter("count_" & Date.Today.Day.ToString & "-" & Date.Today.Month.ToString & "-" & Date.Today.Year.ToString & ".csv", True)
-                    myStreamWriter.WriteLine(iiTT)
+                    myStreamWriter.WriteLine(log_string)
                     myStreamWriter.Close()
 
-                    TextBox1.Text = TextBox1.Text & iiTT & ControlChars.NewLine
+                    TextBox1.Text = TextBox1.Text & log_string & ControlChars.NewLine
                 End If
 
             Next

@@ -319,34 +319,34 @@ Partial Public Class Form1
                 End If
             Next
             StatusBarPanel1.Text = "U or R?"
-            Dim ol As String = ""
-            Dim ol_f_l As String = ""
-            Dim ol2 As String = ""
+            Dim hand As String = ""
+            Dim finger As String = ""
+            Dim uorr_symbol As String = ""
             ' Hand and finger are read from fixed positions counted back from the end of name: the
             ' hand letter 6th from the end and the finger digit 5th from the end. The substrings
             ' below need name to be at least 14 characters long.
             If name(name.Length() - 6) = "R" Then
-                ol += "Right"
+                hand += "Right"
             ElseIf name(name.Length() - 6) = "L" Then
-                ol += "Left"
+                hand += "Left"
             End If
 
             If name(name.Length() - 5) = "1" Then
-                ol_f_l += "Thumb"
+                finger += "Thumb"
             ElseIf name(name.Length() - 5) = "2" Then
-                ol_f_l += "Index"
+                finger += "Index"
             ElseIf name(name.Length() - 5) = "3" Then
-                ol_f_l += "Middle"
+                finger += "Middle"
             ElseIf name(name.Length() - 5) = "4" Then
-                ol_f_l += "Ring"
+                finger += "Ring"
             ElseIf name(name.Length() - 5) = "5" Then
-                ol_f_l += "Pinky"
+                finger += "Pinky"
             End If
             ' U or R depends on the hand and on whether point1 lies right of point2. The matching
             ' manual box, CLeft for U and CRight for R, is added to the count.
-            If ol = "Right" Then
+            If hand = "Right" Then
                 If point1.X > point2.X Then
-                    ol2 += "U"
+                    uorr_symbol += "U"
                     ' Val of an empty box is 0, so only a nonzero entry changes the count. Int
                     ' rounds down, and a negative entry subtracts.
                     If Val(CLeft.Text) = 0 Or CLeft.Text = "" Then
@@ -355,23 +355,23 @@ Partial Public Class Form1
                     End If
 
                 Else
-                    ol2 += "R"
+                    uorr_symbol += "R"
                     If Val(CRight.Text) = 0 Or CRight.Text = "" Then
 
                     Else
                         count = count + Int(Val(CRight.Text))
                     End If
                 End If
-            ElseIf ol = "Left" Then
+            ElseIf hand = "Left" Then
                 If point1.X > point2.X Then
-                    ol2 += "R"
+                    uorr_symbol += "R"
                     If Val(CRight.Text) = 0 Or CRight.Text = "" Then
 
                     Else
                         count = count + Int(Val(CRight.Text))
                     End If
                 Else
-                    ol2 += "U"
+                    uorr_symbol += "U"
                     If Val(CLeft.Text) = 0 Or CLeft.Text = "" Then
 
                     Else
@@ -381,11 +381,11 @@ Partial Public Class Form1
             End If
 
             If out_rot_img = True Then
-                dim_img.Save(name + "_r_" + ol2 + ".png", ImageFormat.Png)
+                dim_img.Save(name + "_r_" + uorr_symbol + ".png", ImageFormat.Png)
             End If
             dim_img.Dispose()
             If out_debug_img = True Then
-                img_chart.Save(name + "_w_" + ol2 + ".png", ImageFormat.Png)
+                img_chart.Save(name + "_w_" + uorr_symbol + ".png", ImageFormat.Png)
             End If
             g2.Dispose()
             aPen_black.Dispose()
@@ -394,7 +394,7 @@ Partial Public Class Form1
 
             outln += name.Substring(name.Length - 14, 7) & ","
             outln += name.Substring(name.Length - 6, 2) & ","
-            outln += ol2 & "," & count.ToString + "," & point1.X.ToString() & "," & point1.Y.ToString() & ","
+            outln += uorr_symbol & "," & count.ToString + "," & point1.X.ToString() & "," & point1.Y.ToString() & ","
             outln += point2.X.ToString() + "," + point2.Y.ToString() + "," + no.ToString() + "," + avr_mode.ToString() + "," + mask.ToString() + "," + mask1a.ToString()
             ' The file is named by day-month-year without zero padding, opened in append mode in
             ' the working directory. One row is added per run.
@@ -404,7 +404,7 @@ Partial Public Class Form1
             outln = ""
             outln += name.Substring(name.Length - 14, 7) & ","
             outln += name.Substring(name.Length - 6, 2) & ","
-            If ol2 = "R" Then
+            If uorr_symbol = "R" Then
                 outln += "U,"
             Else
                 outln += "R,"

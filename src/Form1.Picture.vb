@@ -291,42 +291,42 @@ Partial Public Class Form1
                     Dim filename As String = OpenFileDialog1.FileName
                     If batch = True Then filename = file_names(Val(StatusBarPanel9.Text))
                     StatusBarPanel1.Text = "U or R?"
-                    Dim tmp4 As String = ""
                     Dim hand As String = ""
-                    Dim loop_num As String = ""
+                    Dim uorr_symbol As String = ""
+                    Dim finger As String = ""
                     ' The file name must end in a hand letter and a finger digit before a
                     ' four-character extension, as in "R2.png". If either character does not
-                    ' match, the field stays empty and hand is logged blank. Names shorter than
+                    ' match, the field stays empty and U or R is logged blank. Names shorter than
                     ' six characters throw.
                     If filename.Chars(filename.Length - 6) = "R" Then
-                        tmp4 = "Right"
+                        hand = "Right"
                     ElseIf filename.Chars(filename.Length - 6) = "L" Then
-                        tmp4 = "Left"
+                        hand = "Left"
                     End If
                     If filename.Chars(filename.Length - 5) = "1" Then
-                        loop_num = "Thumb"
+                        finger = "Thumb"
                     ElseIf filename.Chars(filename.Length - 5) = "2" Then
-                        loop_num = "Index"
+                        finger = "Index"
                     ElseIf filename.Chars(filename.Length - 5) = "3" Then
-                        loop_num = "Middle"
+                        finger = "Middle"
                     ElseIf filename.Chars(filename.Length - 5) = "4" Then
-                        loop_num = "Ring"
+                        finger = "Ring"
                     ElseIf filename.Chars(filename.Length - 5) = "5" Then
-                        loop_num = "Pinky"
+                        finger = "Pinky"
                     End If
                     ' For the right hand a line drawn leftward logs "U". The left hand is
                     ' mirrored.
-                    If tmp4 = "Right" Then
+                    If hand = "Right" Then
                         If point1.X > point2.X Then
-                            hand = "U"
+                            uorr_symbol = "U"
                         Else
-                            hand = "R"
+                            uorr_symbol = "R"
                         End If
-                    ElseIf tmp4 = "Left" Then
+                    ElseIf hand = "Left" Then
                         If point1.X > point2.X Then
-                            hand = "R"
+                            uorr_symbol = "R"
                         Else
-                            hand = "U"
+                            uorr_symbol = "U"
                         End If
                     End If
                     ' The record fields are: seven characters ending eight before the end, the
@@ -335,7 +335,7 @@ Partial Public Class Form1
                     res_str &= filename.Substring(filename.Length - 14, 7) & ","
                     res_str &= filename.Substring(filename.Length - 6, 2) & ","
 
-                    res_str &= hand & "," & nr.ToString & "," & point1.X.ToString & "," & point1.Y.ToString & ","
+                    res_str &= uorr_symbol & "," & nr.ToString & "," & point1.X.ToString & "," & point1.Y.ToString & ","
                     res_str &= point2.X.ToString & "," & point2.Y.ToString & "," & no.ToString & "," & mask.ToString
                     TextBox1.Text += vbCrLf & res_str & vbCrLf
                     ' The loop set no to each width; "all" stays chosen for the next count.
