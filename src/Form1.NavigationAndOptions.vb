@@ -1,7 +1,7 @@
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-#Region "  debug  "
+#Region " Batch "
     Private Sub StatusBar1_PanelClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.StatusBarPanelClickEventArgs) Handles StatusBar1.PanelClick
         ' Panel 1 steps back and panel 5 steps forward. Panel 9 holds the current image number and
         ' panel 7 holds the batch size, both as text, so they are parsed back with Val on every
@@ -282,7 +282,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub clear_btn_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles clear_btn.Click
+    Private Sub clear_btn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles clear_btn.Click
         ' norm_img exists only after an image has been opened, so without this guard Clone would
         ' be called on Nothing.
         If opened Then

@@ -351,7 +351,7 @@ Partial Public Class Form1
     ''' The status panels double as the store for the last cursor position that the Click handler
     ''' reads.
     ''' </summary>
-    Private Sub PictureBox1_MouseMove1(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseMove
+    Private Sub PictureBox1_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseMove
         StatusBarPanel2.Text = e.X.ToString
         StatusBarPanel3.Text = e.Y.ToString
     End Sub
