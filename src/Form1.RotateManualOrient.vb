@@ -212,7 +212,7 @@ Partial Public Class Form1
         Dim eta(img_2.Width - 1, img_2.Height - 1) As vector
         Dim yEl As vector
         Dim FiNumb As vector
-        Dim nx23, ny23, g23 As Double
+        Dim sum_xx, sum_yy, sum_xy As Double
         Dim fiMy(img_2.Width - 1, img_2.Height - 1) As Double
         Dim fiFP(img_2.Width - 1, img_2.Height - 1) As Double
         Dim h As Integer
@@ -275,58 +275,57 @@ Partial Public Class Form1
                 orient.SetPixel(i, j, Color.FromArgb(h, h, h))
             Next
         Next
-        ' FingerPrint
         ' Weight table indexed by offset + 7, so offsets -7..7 map to 0..14. It is symmetric in
         ' both axes and about its diagonal.
-        Dim FingerPrint(14, 14) As Double
-        FingerPrint(0, 0) = 0.00052666 : FingerPrint(0, 1) = 0.00079061 : FingerPrint(0, 2) = 0.0011149 : FingerPrint(0, 3) = 0.0014771 : FingerPrint(0, 4) = 0.0018382 : FingerPrint(0, 5) = 0.0021491 : FingerPrint(0, 6) = 0.0023603 : FingerPrint(0, 7) = 0.0024352 : FingerPrint(0, 8) = 0.0023603 : FingerPrint(0, 9) = 0.0021491 : FingerPrint(0, 10) = 0.0018382 : FingerPrint(0, 11) = 0.0014771 : FingerPrint(0, 12) = 0.0011149 : FingerPrint(0, 13) = 0.00079061 : FingerPrint(0, 14) = 0.00052666
-        FingerPrint(1, 0) = 0.00079061 : FingerPrint(1, 1) = 0.0011868 : FingerPrint(1, 2) = 0.0016737 : FingerPrint(1, 3) = 0.0022173 : FingerPrint(1, 4) = 0.0027595 : FingerPrint(1, 5) = 0.0032262 : FingerPrint(1, 6) = 0.0035433 : FingerPrint(1, 7) = 0.0036557 : FingerPrint(1, 8) = 0.0035433 : FingerPrint(1, 9) = 0.0032262 : FingerPrint(1, 10) = 0.0027595 : FingerPrint(1, 11) = 0.0022173 : FingerPrint(1, 12) = 0.0016737 : FingerPrint(1, 13) = 0.0011868 : FingerPrint(1, 14) = 0.00079061
-        FingerPrint(2, 0) = 0.0011149 : FingerPrint(2, 1) = 0.0016737 : FingerPrint(2, 2) = 0.0023603 : FingerPrint(2, 3) = 0.0031269 : FingerPrint(2, 4) = 0.0038915 : FingerPrint(2, 5) = 0.0045496 : FingerPrint(2, 6) = 0.0049968 : FingerPrint(2, 7) = 0.0051554 : FingerPrint(2, 8) = 0.0049968 : FingerPrint(2, 9) = 0.0045496 : FingerPrint(2, 10) = 0.0038915 : FingerPrint(2, 11) = 0.0031269 : FingerPrint(2, 12) = 0.0023603 : FingerPrint(2, 13) = 0.0016737 : FingerPrint(2, 14) = 0.0011149
-        FingerPrint(3, 0) = 0.0014771 : FingerPrint(3, 1) = 0.0022173 : FingerPrint(3, 2) = 0.0031269 : FingerPrint(3, 3) = 0.0041425 : FingerPrint(3, 4) = 0.0051554 : FingerPrint(3, 5) = 0.0060273 : FingerPrint(3, 6) = 0.0066197 : FingerPrint(3, 7) = 0.0068298 : FingerPrint(3, 8) = 0.0066197 : FingerPrint(3, 9) = 0.0060273 : FingerPrint(3, 10) = 0.0051554 : FingerPrint(3, 11) = 0.0041425 : FingerPrint(3, 12) = 0.0031269 : FingerPrint(3, 13) = 0.0022173 : FingerPrint(3, 14) = 0.0014771
-        FingerPrint(4, 0) = 0.0018382 : FingerPrint(4, 1) = 0.0027595 : FingerPrint(4, 2) = 0.0038915 : FingerPrint(4, 3) = 0.0051554 : FingerPrint(4, 4) = 0.006416 : FingerPrint(4, 5) = 0.0075011 : FingerPrint(4, 6) = 0.0082383 : FingerPrint(4, 7) = 0.0084999 : FingerPrint(4, 8) = 0.0082383 : FingerPrint(4, 9) = 0.0075011 : FingerPrint(4, 10) = 0.006416 : FingerPrint(4, 11) = 0.0051554 : FingerPrint(4, 12) = 0.0038915 : FingerPrint(4, 13) = 0.0027595 : FingerPrint(4, 14) = 0.0018382
-        FingerPrint(5, 0) = 0.0021491 : FingerPrint(5, 1) = 0.0032262 : FingerPrint(5, 2) = 0.0045496 : FingerPrint(5, 3) = 0.0060273 : FingerPrint(5, 4) = 0.0075011 : FingerPrint(5, 5) = 0.0087697 : FingerPrint(5, 6) = 0.0096316 : FingerPrint(5, 7) = 0.0099373 : FingerPrint(5, 8) = 0.0096316 : FingerPrint(5, 9) = 0.0087697 : FingerPrint(5, 10) = 0.0075011 : FingerPrint(5, 11) = 0.0060273 : FingerPrint(5, 12) = 0.0045496 : FingerPrint(5, 13) = 0.0032262 : FingerPrint(5, 14) = 0.0021491
-        FingerPrint(6, 0) = 0.0023603 : FingerPrint(6, 1) = 0.0035433 : FingerPrint(6, 2) = 0.0049968 : FingerPrint(6, 3) = 0.0066197 : FingerPrint(6, 4) = 0.0082383 : FingerPrint(6, 5) = 0.0096316 : FingerPrint(6, 6) = 0.010578 : FingerPrint(6, 7) = 0.010914 : FingerPrint(6, 8) = 0.010578 : FingerPrint(6, 9) = 0.0096316 : FingerPrint(6, 10) = 0.0082383 : FingerPrint(6, 11) = 0.0066197 : FingerPrint(6, 12) = 0.0049968 : FingerPrint(6, 13) = 0.0035433 : FingerPrint(6, 14) = 0.0023603
-        FingerPrint(7, 0) = 0.0024352 : FingerPrint(7, 1) = 0.0036557 : FingerPrint(7, 2) = 0.0051554 : FingerPrint(7, 3) = 0.0068298 : FingerPrint(7, 4) = 0.0084999 : FingerPrint(7, 5) = 0.0099373 : FingerPrint(7, 6) = 0.010914 : FingerPrint(7, 7) = 0.01126 : FingerPrint(7, 8) = 0.010914 : FingerPrint(7, 9) = 0.0099373 : FingerPrint(7, 10) = 0.0084999 : FingerPrint(7, 11) = 0.0068298 : FingerPrint(7, 12) = 0.0051554 : FingerPrint(7, 13) = 0.0036557 : FingerPrint(7, 14) = 0.0024352
-        FingerPrint(8, 0) = 0.0023603 : FingerPrint(8, 1) = 0.0035433 : FingerPrint(8, 2) = 0.0049968 : FingerPrint(8, 3) = 0.0066197 : FingerPrint(8, 4) = 0.0082383 : FingerPrint(8, 5) = 0.0096316 : FingerPrint(8, 6) = 0.010578 : FingerPrint(8, 7) = 0.010914 : FingerPrint(8, 8) = 0.010578 : FingerPrint(8, 9) = 0.0096316 : FingerPrint(8, 10) = 0.0082383 : FingerPrint(8, 11) = 0.0066197 : FingerPrint(8, 12) = 0.0049968 : FingerPrint(8, 13) = 0.0035433 : FingerPrint(8, 14) = 0.0023603
-        FingerPrint(9, 0) = 0.0021491 : FingerPrint(9, 1) = 0.0032262 : FingerPrint(9, 2) = 0.0045496 : FingerPrint(9, 3) = 0.0060273 : FingerPrint(9, 4) = 0.0075011 : FingerPrint(9, 5) = 0.0087697 : FingerPrint(9, 6) = 0.0096316 : FingerPrint(9, 7) = 0.0099373 : FingerPrint(9, 8) = 0.0096316 : FingerPrint(9, 9) = 0.0087697 : FingerPrint(9, 10) = 0.0075011 : FingerPrint(9, 11) = 0.0060273 : FingerPrint(9, 12) = 0.0045496 : FingerPrint(9, 13) = 0.0032262 : FingerPrint(9, 14) = 0.0021491
-        FingerPrint(10, 0) = 0.0018382 : FingerPrint(10, 1) = 0.0027595 : FingerPrint(10, 2) = 0.0038915 : FingerPrint(10, 3) = 0.0051554 : FingerPrint(10, 4) = 0.006416 : FingerPrint(10, 5) = 0.0075011 : FingerPrint(10, 6) = 0.0082383 : FingerPrint(10, 7) = 0.0084999 : FingerPrint(10, 8) = 0.0082383 : FingerPrint(10, 9) = 0.0075011 : FingerPrint(10, 10) = 0.006416 : FingerPrint(10, 11) = 0.0051554 : FingerPrint(10, 12) = 0.0038915 : FingerPrint(10, 13) = 0.0027595 : FingerPrint(10, 14) = 0.0018382
-        FingerPrint(11, 0) = 0.0014771 : FingerPrint(11, 1) = 0.0022173 : FingerPrint(11, 2) = 0.0031269 : FingerPrint(11, 3) = 0.0041425 : FingerPrint(11, 4) = 0.0051554 : FingerPrint(11, 5) = 0.0060273 : FingerPrint(11, 6) = 0.0066197 : FingerPrint(11, 7) = 0.0068298 : FingerPrint(11, 8) = 0.0066197 : FingerPrint(11, 9) = 0.0060273 : FingerPrint(11, 10) = 0.0051554 : FingerPrint(11, 11) = 0.0041425 : FingerPrint(11, 12) = 0.0031269 : FingerPrint(11, 13) = 0.0022173 : FingerPrint(11, 14) = 0.0014771
-        FingerPrint(12, 0) = 0.0011149 : FingerPrint(12, 1) = 0.0016737 : FingerPrint(12, 2) = 0.0023603 : FingerPrint(12, 3) = 0.0031269 : FingerPrint(12, 4) = 0.0038915 : FingerPrint(12, 5) = 0.0045496 : FingerPrint(12, 6) = 0.0049968 : FingerPrint(12, 7) = 0.0051554 : FingerPrint(12, 8) = 0.0049968 : FingerPrint(12, 9) = 0.0045496 : FingerPrint(12, 10) = 0.0038915 : FingerPrint(12, 11) = 0.0031269 : FingerPrint(12, 12) = 0.0023603 : FingerPrint(12, 13) = 0.0016737 : FingerPrint(12, 14) = 0.0011149
-        FingerPrint(13, 0) = 0.00079061 : FingerPrint(13, 1) = 0.0011868 : FingerPrint(13, 2) = 0.0016737 : FingerPrint(13, 3) = 0.0022173 : FingerPrint(13, 4) = 0.0027595 : FingerPrint(13, 5) = 0.0032262 : FingerPrint(13, 6) = 0.0035433 : FingerPrint(13, 7) = 0.0036557 : FingerPrint(13, 8) = 0.0035433 : FingerPrint(13, 9) = 0.0032262 : FingerPrint(13, 10) = 0.0027595 : FingerPrint(13, 11) = 0.0022173 : FingerPrint(13, 12) = 0.0016737 : FingerPrint(13, 13) = 0.0011868 : FingerPrint(13, 14) = 0.00079061
-        FingerPrint(14, 0) = 0.00052666 : FingerPrint(14, 1) = 0.00079061 : FingerPrint(14, 2) = 0.0011149 : FingerPrint(14, 3) = 0.0014771 : FingerPrint(14, 4) = 0.0018382 : FingerPrint(14, 5) = 0.0021491 : FingerPrint(14, 6) = 0.0023603 : FingerPrint(14, 7) = 0.0024352 : FingerPrint(14, 8) = 0.0023603 : FingerPrint(14, 9) = 0.0021491 : FingerPrint(14, 10) = 0.0018382 : FingerPrint(14, 11) = 0.0014771 : FingerPrint(14, 12) = 0.0011149 : FingerPrint(14, 13) = 0.00079061 : FingerPrint(14, 14) = 0.00052666
+        Dim gauss_window(14, 14) As Double
+        gauss_window(0, 0) = 0.00052666 : gauss_window(0, 1) = 0.00079061 : gauss_window(0, 2) = 0.0011149 : gauss_window(0, 3) = 0.0014771 : gauss_window(0, 4) = 0.0018382 : gauss_window(0, 5) = 0.0021491 : gauss_window(0, 6) = 0.0023603 : gauss_window(0, 7) = 0.0024352 : gauss_window(0, 8) = 0.0023603 : gauss_window(0, 9) = 0.0021491 : gauss_window(0, 10) = 0.0018382 : gauss_window(0, 11) = 0.0014771 : gauss_window(0, 12) = 0.0011149 : gauss_window(0, 13) = 0.00079061 : gauss_window(0, 14) = 0.00052666
+        gauss_window(1, 0) = 0.00079061 : gauss_window(1, 1) = 0.0011868 : gauss_window(1, 2) = 0.0016737 : gauss_window(1, 3) = 0.0022173 : gauss_window(1, 4) = 0.0027595 : gauss_window(1, 5) = 0.0032262 : gauss_window(1, 6) = 0.0035433 : gauss_window(1, 7) = 0.0036557 : gauss_window(1, 8) = 0.0035433 : gauss_window(1, 9) = 0.0032262 : gauss_window(1, 10) = 0.0027595 : gauss_window(1, 11) = 0.0022173 : gauss_window(1, 12) = 0.0016737 : gauss_window(1, 13) = 0.0011868 : gauss_window(1, 14) = 0.00079061
+        gauss_window(2, 0) = 0.0011149 : gauss_window(2, 1) = 0.0016737 : gauss_window(2, 2) = 0.0023603 : gauss_window(2, 3) = 0.0031269 : gauss_window(2, 4) = 0.0038915 : gauss_window(2, 5) = 0.0045496 : gauss_window(2, 6) = 0.0049968 : gauss_window(2, 7) = 0.0051554 : gauss_window(2, 8) = 0.0049968 : gauss_window(2, 9) = 0.0045496 : gauss_window(2, 10) = 0.0038915 : gauss_window(2, 11) = 0.0031269 : gauss_window(2, 12) = 0.0023603 : gauss_window(2, 13) = 0.0016737 : gauss_window(2, 14) = 0.0011149
+        gauss_window(3, 0) = 0.0014771 : gauss_window(3, 1) = 0.0022173 : gauss_window(3, 2) = 0.0031269 : gauss_window(3, 3) = 0.0041425 : gauss_window(3, 4) = 0.0051554 : gauss_window(3, 5) = 0.0060273 : gauss_window(3, 6) = 0.0066197 : gauss_window(3, 7) = 0.0068298 : gauss_window(3, 8) = 0.0066197 : gauss_window(3, 9) = 0.0060273 : gauss_window(3, 10) = 0.0051554 : gauss_window(3, 11) = 0.0041425 : gauss_window(3, 12) = 0.0031269 : gauss_window(3, 13) = 0.0022173 : gauss_window(3, 14) = 0.0014771
+        gauss_window(4, 0) = 0.0018382 : gauss_window(4, 1) = 0.0027595 : gauss_window(4, 2) = 0.0038915 : gauss_window(4, 3) = 0.0051554 : gauss_window(4, 4) = 0.006416 : gauss_window(4, 5) = 0.0075011 : gauss_window(4, 6) = 0.0082383 : gauss_window(4, 7) = 0.0084999 : gauss_window(4, 8) = 0.0082383 : gauss_window(4, 9) = 0.0075011 : gauss_window(4, 10) = 0.006416 : gauss_window(4, 11) = 0.0051554 : gauss_window(4, 12) = 0.0038915 : gauss_window(4, 13) = 0.0027595 : gauss_window(4, 14) = 0.0018382
+        gauss_window(5, 0) = 0.0021491 : gauss_window(5, 1) = 0.0032262 : gauss_window(5, 2) = 0.0045496 : gauss_window(5, 3) = 0.0060273 : gauss_window(5, 4) = 0.0075011 : gauss_window(5, 5) = 0.0087697 : gauss_window(5, 6) = 0.0096316 : gauss_window(5, 7) = 0.0099373 : gauss_window(5, 8) = 0.0096316 : gauss_window(5, 9) = 0.0087697 : gauss_window(5, 10) = 0.0075011 : gauss_window(5, 11) = 0.0060273 : gauss_window(5, 12) = 0.0045496 : gauss_window(5, 13) = 0.0032262 : gauss_window(5, 14) = 0.0021491
+        gauss_window(6, 0) = 0.0023603 : gauss_window(6, 1) = 0.0035433 : gauss_window(6, 2) = 0.0049968 : gauss_window(6, 3) = 0.0066197 : gauss_window(6, 4) = 0.0082383 : gauss_window(6, 5) = 0.0096316 : gauss_window(6, 6) = 0.010578 : gauss_window(6, 7) = 0.010914 : gauss_window(6, 8) = 0.010578 : gauss_window(6, 9) = 0.0096316 : gauss_window(6, 10) = 0.0082383 : gauss_window(6, 11) = 0.0066197 : gauss_window(6, 12) = 0.0049968 : gauss_window(6, 13) = 0.0035433 : gauss_window(6, 14) = 0.0023603
+        gauss_window(7, 0) = 0.0024352 : gauss_window(7, 1) = 0.0036557 : gauss_window(7, 2) = 0.0051554 : gauss_window(7, 3) = 0.0068298 : gauss_window(7, 4) = 0.0084999 : gauss_window(7, 5) = 0.0099373 : gauss_window(7, 6) = 0.010914 : gauss_window(7, 7) = 0.01126 : gauss_window(7, 8) = 0.010914 : gauss_window(7, 9) = 0.0099373 : gauss_window(7, 10) = 0.0084999 : gauss_window(7, 11) = 0.0068298 : gauss_window(7, 12) = 0.0051554 : gauss_window(7, 13) = 0.0036557 : gauss_window(7, 14) = 0.0024352
+        gauss_window(8, 0) = 0.0023603 : gauss_window(8, 1) = 0.0035433 : gauss_window(8, 2) = 0.0049968 : gauss_window(8, 3) = 0.0066197 : gauss_window(8, 4) = 0.0082383 : gauss_window(8, 5) = 0.0096316 : gauss_window(8, 6) = 0.010578 : gauss_window(8, 7) = 0.010914 : gauss_window(8, 8) = 0.010578 : gauss_window(8, 9) = 0.0096316 : gauss_window(8, 10) = 0.0082383 : gauss_window(8, 11) = 0.0066197 : gauss_window(8, 12) = 0.0049968 : gauss_window(8, 13) = 0.0035433 : gauss_window(8, 14) = 0.0023603
+        gauss_window(9, 0) = 0.0021491 : gauss_window(9, 1) = 0.0032262 : gauss_window(9, 2) = 0.0045496 : gauss_window(9, 3) = 0.0060273 : gauss_window(9, 4) = 0.0075011 : gauss_window(9, 5) = 0.0087697 : gauss_window(9, 6) = 0.0096316 : gauss_window(9, 7) = 0.0099373 : gauss_window(9, 8) = 0.0096316 : gauss_window(9, 9) = 0.0087697 : gauss_window(9, 10) = 0.0075011 : gauss_window(9, 11) = 0.0060273 : gauss_window(9, 12) = 0.0045496 : gauss_window(9, 13) = 0.0032262 : gauss_window(9, 14) = 0.0021491
+        gauss_window(10, 0) = 0.0018382 : gauss_window(10, 1) = 0.0027595 : gauss_window(10, 2) = 0.0038915 : gauss_window(10, 3) = 0.0051554 : gauss_window(10, 4) = 0.006416 : gauss_window(10, 5) = 0.0075011 : gauss_window(10, 6) = 0.0082383 : gauss_window(10, 7) = 0.0084999 : gauss_window(10, 8) = 0.0082383 : gauss_window(10, 9) = 0.0075011 : gauss_window(10, 10) = 0.006416 : gauss_window(10, 11) = 0.0051554 : gauss_window(10, 12) = 0.0038915 : gauss_window(10, 13) = 0.0027595 : gauss_window(10, 14) = 0.0018382
+        gauss_window(11, 0) = 0.0014771 : gauss_window(11, 1) = 0.0022173 : gauss_window(11, 2) = 0.0031269 : gauss_window(11, 3) = 0.0041425 : gauss_window(11, 4) = 0.0051554 : gauss_window(11, 5) = 0.0060273 : gauss_window(11, 6) = 0.0066197 : gauss_window(11, 7) = 0.0068298 : gauss_window(11, 8) = 0.0066197 : gauss_window(11, 9) = 0.0060273 : gauss_window(11, 10) = 0.0051554 : gauss_window(11, 11) = 0.0041425 : gauss_window(11, 12) = 0.0031269 : gauss_window(11, 13) = 0.0022173 : gauss_window(11, 14) = 0.0014771
+        gauss_window(12, 0) = 0.0011149 : gauss_window(12, 1) = 0.0016737 : gauss_window(12, 2) = 0.0023603 : gauss_window(12, 3) = 0.0031269 : gauss_window(12, 4) = 0.0038915 : gauss_window(12, 5) = 0.0045496 : gauss_window(12, 6) = 0.0049968 : gauss_window(12, 7) = 0.0051554 : gauss_window(12, 8) = 0.0049968 : gauss_window(12, 9) = 0.0045496 : gauss_window(12, 10) = 0.0038915 : gauss_window(12, 11) = 0.0031269 : gauss_window(12, 12) = 0.0023603 : gauss_window(12, 13) = 0.0016737 : gauss_window(12, 14) = 0.0011149
+        gauss_window(13, 0) = 0.00079061 : gauss_window(13, 1) = 0.0011868 : gauss_window(13, 2) = 0.0016737 : gauss_window(13, 3) = 0.0022173 : gauss_window(13, 4) = 0.0027595 : gauss_window(13, 5) = 0.0032262 : gauss_window(13, 6) = 0.0035433 : gauss_window(13, 7) = 0.0036557 : gauss_window(13, 8) = 0.0035433 : gauss_window(13, 9) = 0.0032262 : gauss_window(13, 10) = 0.0027595 : gauss_window(13, 11) = 0.0022173 : gauss_window(13, 12) = 0.0016737 : gauss_window(13, 13) = 0.0011868 : gauss_window(13, 14) = 0.00079061
+        gauss_window(14, 0) = 0.00052666 : gauss_window(14, 1) = 0.00079061 : gauss_window(14, 2) = 0.0011149 : gauss_window(14, 3) = 0.0014771 : gauss_window(14, 4) = 0.0018382 : gauss_window(14, 5) = 0.0021491 : gauss_window(14, 6) = 0.0023603 : gauss_window(14, 7) = 0.0024352 : gauss_window(14, 8) = 0.0023603 : gauss_window(14, 9) = 0.0021491 : gauss_window(14, 10) = 0.0018382 : gauss_window(14, 11) = 0.0014771 : gauss_window(14, 12) = 0.0011149 : gauss_window(14, 13) = 0.00079061 : gauss_window(14, 14) = 0.00052666
 
         For j = 0 To img_2.Height - 1
             For i = 0 To img_2.Width - 1
                 StatusBarPanel1.Text = (j + 1).ToString & "/" & img_2.Height.ToString
-                nx23 = 0
-                ny23 = 0
-                g23 = 0
+                sum_xx = 0
+                sum_yy = 0
+                sum_xy = 0
                 For h = -7 To 7
                     For k As Integer = -7 To 7
                         ' Window cells outside the image add nothing, and the sums are not
                         ' rescaled. Near the border only the in-image part of the window shapes
                         ' the result.
                         If (i + k) < 0 Or (j + h) < 0 Or (i + k) > (img_2.Width - 1) Or (j + h) > (img_2.Height - 1) Then
-                            nx23 += 0
-                            ny23 += 0
-                            g23 += 0
+                            sum_xx += 0
+                            sum_yy += 0
+                            sum_xy += 0
                         Else
-                            nx23 += xdif(i + k, j + h) * xdif(i + k, j + h) * FingerPrint(k + 7, h + 7)
-                            ny23 += ydif(i + k, j + h) * ydif(i + k, j + h) * FingerPrint(k + 7, h + 7)
-                            g23 += xdif(i + k, j + h) * ydif(i + k, j + h) * FingerPrint(k + 7, h + 7)
+                            sum_xx += xdif(i + k, j + h) * xdif(i + k, j + h) * gauss_window(k + 7, h + 7)
+                            sum_yy += ydif(i + k, j + h) * ydif(i + k, j + h) * gauss_window(k + 7, h + 7)
+                            sum_xy += xdif(i + k, j + h) * ydif(i + k, j + h) * gauss_window(k + 7, h + 7)
                         End If
                     Next
                 Next
                 ' Same direction formula as the first pass, applied to the windowed sums. Only the
                 ' ratio of the sums matters, so the overall weight scale cancels out.
-                If g23 <> 0 Then
-                    Dim tet As Double = (ny23 - nx23) / (2 * g23)
-                    Dim ssign As Double = Math.Sign(g23)
+                If sum_xy <> 0 Then
+                    Dim tet As Double = (sum_yy - sum_xx) / (2 * sum_xy)
+                    Dim ssign As Double = Math.Sign(sum_xy)
                     Dim xyim As Double = Math.Sqrt(tet * tet + 1)
                     FiNumb = New vector(1, tet - ssign * xyim)
-                ElseIf g23 = 0 And nx23 <= ny23 Then
+                ElseIf sum_xy = 0 And sum_xx <= sum_yy Then
                     FiNumb = New vector(1, 0)
-                ElseIf g23 = 0 And nx23 > ny23 Then
+                ElseIf sum_xy = 0 And sum_xx > sum_yy Then
                     FiNumb = New vector(0, 1)
                 End If
                 If FiNumb.x <> 0 Then
